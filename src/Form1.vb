@@ -53,6 +53,7 @@ Public Class Form1
                         PrintV3()
 
                     Case "V4"
+                        PrintV4()
 
                 End Select
 
