@@ -19,7 +19,7 @@ Public Class AnalysePPTests
         Directory.Delete(strDossier, True)
     End Sub
 
-    ' Starts AnalysePP under a French culture; the output is read once the process has ended.
+    ' Starts AnalysePP in the temporary folder under a French culture, its output redirected.
     Private Function Lancer(ByVal ParamArray strArguments() As String) As Process
         Dim psInfo As New ProcessStartInfo("mono")
         psInfo.Arguments = "'" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AnalysePP.exe") & "' '" & String.Join("' '", strArguments) & "'"
