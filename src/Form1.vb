@@ -34,8 +34,8 @@ Public Class Form1
         End With
 
         ' "D" opens the designer. "P" picks the output through the variant: V1 uses the print
-        ' dialog, V2 the preview, V3 direct printing to a named printer. Any other type ends with
-        ' an error message.
+        ' dialog, V2 the preview, V3 direct printing to a named printer, V4 the PDF export. Any
+        ' other type or variant ends with an error message and closes the form.
         Select Case strType
             Case "D"
                 Print(strType)
@@ -55,10 +55,15 @@ Public Class Form1
                     Case "V4"
                         PrintV4()
 
+                    Case Else
+                        MsgBox("Erreur Parametre !", MsgBoxStyle.OkOnly)
+                        Me.Close()
+
                 End Select
 
             Case Else
                 MsgBox("Erreur Parametre !", MsgBoxStyle.OkOnly)
+                Me.Close()
                 Exit Sub
 
         End Select

@@ -168,16 +168,14 @@ Public Class AnalysePPTests
         VerifierRapport(strResultat)
     End Sub
 
-    <Fact>
-    Public Sub TypeErrone_AfficheErreurParametre()
-        Using pAnalyse As Process = Lancer("CompteResultat.xml", "rapport.lst", "/x", "/v1", "", "False")
-            Try
-                Assert.Contains("Erreur Parametre !", LireMessage("AnalysePP"))
-            Finally
-                ' The form stays open after this message.
-                pAnalyse.Kill()
-            End Try
-        End Using
+    <Theory>
+    <InlineData("/x", "/v1")>
+    <InlineData("/p", "/v5")>
+    Public Sub ParametreErrone_AfficheErreurParametreEtSeFerme(ByVal strType As String, ByVal strVariante As String)
+        Dim pAnalyse As Process = Lancer("CompteResultat.xml", "rapport.lst", strType, strVariante, "", "False")
+
+        Assert.Contains("Erreur Parametre !", LireMessage("AnalysePP"))
+        Assert.Equal("", Sortie(pAnalyse))
     End Sub
 
     <Fact>
