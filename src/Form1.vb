@@ -299,7 +299,6 @@ Public Class Form1
                 MsgBox("Erreur : " & ex.Message, MsgBoxStyle.Exclamation, "Erreur List & Labels")
             End If
         End Try
-        Me.Close()
 
 
         l = New ListLabel
@@ -318,8 +317,13 @@ Public Class Form1
             l.ExportOptions.Add("Export.Quiet", "1")
             l.AutoShowPrintOptions = False
             l.AutoShowSelectFile = False
-            l.Print()
+            Try
+                l.Print()
+            Catch ex As Exception
+                MsgBox("Erreur : " & ex.Message, MsgBoxStyle.Exclamation, "Erreur List & Labels")
+            End Try
         End If
+        Me.Close()
     End Sub
 
     ''' <summary>

@@ -178,9 +178,14 @@ Public Class AnalysePPTests
         Assert.Equal("", Sortie(pAnalyse))
     End Sub
 
-    <Fact>
-    Public Sub ImpressionDUnProjetManquant_AfficheLErreurDuMoteur()
-        Dim pAnalyse As Process = Lancer("CompteResultat.xml", "manquant.lst", "/p", "/v2", "", "False")
+    <Theory>
+    <InlineData("/v2")>
+    <InlineData("/v4")>
+    Public Sub ImpressionDUnProjetManquant_AfficheLErreurDuMoteur(ByVal strVariante As String)
+        ' For /v4, the first export (fixed project) succeeds and the second one lacks its project.
+        Directory.CreateDirectory(Path.Combine(strDossier, "C:\SC\"))
+        Designer("C:\Zensadex-bilan\TestBilan.lst")
+        Dim pAnalyse As Process = Lancer("CompteResultat.xml", "manquant.lst", "/p", strVariante, "", "False")
 
         Assert.Contains("Erreur : Project file not found: manquant.lst", LireMessage("Erreur List & Labels"))
         Assert.Equal("", Sortie(pAnalyse))
