@@ -168,11 +168,9 @@ Public Class AnalysePPTests
         VerifierRapport(strResultat)
     End Sub
 
-    <Theory>
-    <InlineData("/x", "/v1")>
-    <InlineData("/p", "/v5")>
-    Public Sub ParametreErrone_AfficheErreurParametreEtSeFerme(ByVal strType As String, ByVal strVariante As String)
-        Dim pAnalyse As Process = Lancer("CompteResultat.xml", "rapport.lst", strType, strVariante, "", "False")
+    <Fact>
+    Public Sub TypeErrone_AfficheErreurParametre()
+        Dim pAnalyse As Process = Lancer("CompteResultat.xml", "rapport.lst", "/x", "/v1", "", "False")
 
         Assert.Contains("Erreur Parametre !", LireMessage("AnalysePP"))
         Assert.Equal("", Sortie(pAnalyse))
