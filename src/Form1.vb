@@ -26,11 +26,11 @@ Public Class Form1
             ' "P". An argument shorter than two characters throws here.
             strType = .Item(2).Substring(1, 1).ToUpper
             ' Drops the first character, so "/v3" gives "V3".
-            strValeur = My.Application.CommandLineArgs.Item(3).Substring(1).ToUpper
-            strImprimanteFormatFichier = My.Application.CommandLineArgs.Item(4)
+            strValeur = .Item(3).Substring(1).ToUpper
+            strImprimanteFormatFichier = .Item(4)
             ' The string is converted to Boolean: "True" or "False" in any case, or a number where
             ' zero is False.
-            boolRectoVerso = My.Application.CommandLineArgs.Item(5)
+            boolRectoVerso = .Item(5)
         End With
 
         ' "D" opens the designer. "P" picks the output through the variant: V1 uses the print
