@@ -284,7 +284,7 @@ Public Class Form1
                 ' definition des options d export en utilisant les noms de cles
                 l.ExportOptions.Add("Export.Target", "pdf")
                 l.ExportOptions.Add("Export.File", "Bilan_01.pdf")
-                l.ExportOptions.Add("Export.Path", "C:\SC\")
+                l.ExportOptions.Add("Export.Path", strPathResultat)
                 l.ExportOptions.Add("Export.Quiet", "1")
                 l.AutoShowPrintOptions = False ' avoid that an Options dialog could possibly popup (since Printing is done without showing boxes)
                 l.AutoShowSelectFile = False
