@@ -8,7 +8,7 @@ Imports System.Drawing.Printing
 Public Class Form1
     Private strXML1 As String
     Private strDesign As String
-    Private strType As Char
+    Private chrType As Char
     Private strValeur As String
     Private strImprimanteFormatFichier As String
     Private boolRectoVerso As Boolean
@@ -24,7 +24,7 @@ Public Class Form1
             strDesign = .Item(1)
             ' Takes only the second character of the argument, so "/d" gives "D" and "/p" gives
             ' "P". An argument shorter than two characters throws here.
-            strType = .Item(2).Substring(1, 1).ToUpper
+            chrType = .Item(2).Substring(1, 1).ToUpper
             ' Drops the first character, so "/v3" gives "V3".
             strValeur = .Item(3).Substring(1).ToUpper
             strImprimanteFormatFichier = .Item(4)
@@ -36,15 +36,15 @@ Public Class Form1
         ' "D" opens the designer. "P" picks the output through the variant: V1 uses the print
         ' dialog, V2 the preview, V3 direct printing to a named printer, V4 the PDF export. Any
         ' other type or variant ends with an error message and closes the form.
-        Select Case strType
+        Select Case chrType
             Case "D"
-                Print(strType)
+                Print(chrType)
 
             Case "P"
 
                 Select Case strValeur
                     Case "V1"
-                        Print(strType)
+                        Print(chrType)
 
                     Case "V2"
                         PrintV2()
