@@ -58,7 +58,7 @@ Public Class AnalysePPTests
 
     ' Answers the window whose title is strTitre with a key, once it is there.
     Private Sub Repondre(ByVal strTitre As String, ByVal strTouche As String)
-        Executer("timeout", "20 xdotool search --sync --name '^" & strTitre & "$' windowfocus sleep 0.5 key " & strTouche)
+        Executer("timeout", "20 xdotool search --sync --onlyvisible --name '^" & strTitre & "$' windowfocus --sync sleep 0.5 key " & strTouche)
     End Sub
 
     ' Copies the text of the message box titled strTitre (Ctrl+C), then closes it with OK.
